@@ -6,7 +6,7 @@ Public Class Form1
     ' ホームに戻る
     '-----------------------------------------
     Private Sub subGoHome()
-        WebBrowser1.Url = New Uri("https://www.yamareco.com/modules/mydata/")
+        WebBrowser1.Url = New Uri(My.Settings.HomeUrl)
     End Sub
 
     '-----------------------------------------

@@ -43,6 +43,15 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://www.yamareco.com/modules/mydata/")> _
+        Public ReadOnly Property HomeUrl() As String
+            Get
+                Return CType(Me("HomeUrl"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
