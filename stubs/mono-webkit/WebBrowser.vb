@@ -80,8 +80,17 @@ Public Class Engine
         Open(url, Nothing)
     End Sub
 
+    ''' <summary>
+    ''' Mono's WinForms also reloads the page each time a modal dialog disables or enables the window
+    ''' (Control.OnEnabledChanged calls Refresh, which WebBrowser turns into a reload). A browser keeps
+    ''' its page then, so such a reload finishes at once on the page as it is.
+    ''' </summary>
     Public Sub Reload(opt As ReloadOption) Implements INavigation.Reload
-        Open(page.Url, Nothing)
+        If New StackTrace().GetFrames().Any(Function(f) f.GetMethod().Name = "OnEnabledChanged") Then
+            If page IsNot Nothing Then RaiseEvent LoadFinished(Me, New LoadFinishedEventArgs(page.Url))
+        Else
+            Open(page.Url, Nothing)
+        End If
     End Sub
 
     ''' <summary>

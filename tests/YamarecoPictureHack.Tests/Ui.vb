@@ -36,8 +36,8 @@ Friend Module Ui
                 Catch ex As Exception
                     failure = ex
                 End Try
-                For Each open In Application.OpenForms.Cast(Of Form).ToList()
-                    open.Dispose()
+                For Each shown In Application.OpenForms.Cast(Of Form).ToList()
+                    shown.Dispose()
                 Next
             End Sub)
         thread.SetApartmentState(Threading.ApartmentState.STA)
@@ -70,5 +70,89 @@ Friend Module Ui
 
     Friend Sub WaitPage(main As Form1)
         WaitFor(Function() main.WebBrowser1.ReadyState = WebBrowserReadyState.Complete AndAlso main.WebBrowser1.Document IsNot Nothing)
+    End Sub
+
+    Friend Sub Open(main As Form1, address As String)
+        main.WebBrowser1.Navigate(address)
+        WaitPage(main)
+    End Sub
+
+    ''' <summary>
+    ''' The photo edit page of a record as the site stand-in serves it now.
+    ''' </summary>
+    Friend Function SitePage(did As String) As String
+        Return New Net.WebClient With {.Encoding = Text.Encoding.UTF8}.DownloadString(Site & "photo_edit?did=" & did)
+    End Function
+
+    ''' <summary>
+    ''' Answers the first form that match finds among those the program opens from now on, modal
+    ''' ones included, from a timer that ticks inside their modal loops.
+    ''' </summary>
+    Private Sub AnswerWhen(match As Func(Of Form, Boolean), reply As Action(Of Form))
+        Dim before = Application.OpenForms.Cast(Of Form).ToList()
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                Dim shown = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso Not before.Contains(f) AndAlso match(f))
+                If shown Is Nothing Then Return
+                timer.Dispose()
+                reply(shown)
+            End Sub
+        timer.Start()
+    End Sub
+
+    Friend Sub Answer(Of T As Form)(reply As Action(Of T))
+        AnswerWhen(Function(f) TypeOf f Is T, Sub(f) reply(CType(f, T)))
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next message box (under Mono a MessageBoxForm, its text in msgbox_text).
+    ''' </summary>
+    Friend Sub AnswerMessage(said As Action(Of String), Optional result As DialogResult = DialogResult.OK)
+        AnswerWhen(Function(f) f.GetType().Name = "MessageBoxForm",
+                   Sub(f)
+                       said(CStr(Field(f, "msgbox_text")))
+                       f.DialogResult = result
+                   End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Answers dialog by typing path as its file name and pressing its open or save button. named
+    ''' gets the file name the program proposed; accepted runs once the dialog took the file.
+    ''' </summary>
+    Friend Sub AnswerFile(dialog As FileDialog, path As String, Optional named As Action(Of String) = Nothing, Optional accepted As Action = Nothing)
+        AnswerWhen(Function(f) f Is Field(dialog, "form"),
+                   Sub(f)
+                       named?.Invoke(dialog.FileName)
+                       CType(Field(dialog, "fileNameComboBox"), ComboBox).Text = path
+                       CType(Field(dialog, "openSaveButton"), Button).PerformClick()
+                       accepted?.Invoke()
+                   End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next InputBox (under Mono a plain form with one text box) with text.
+    ''' </summary>
+    Friend Sub AnswerInput(text As String)
+        AnswerWhen(Function(f) f.GetType() Is GetType(Form) AndAlso f.Controls.OfType(Of TextBox).Any(),
+                   Sub(f)
+                       f.Controls.OfType(Of TextBox).Single().Text = text
+                       CType(f.AcceptButton, Button).PerformClick()
+                   End Sub)
+    End Sub
+
+    Friend Function Field(target As Object, name As String) As Object
+        Dim type = target.GetType()
+        Do Until type.GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance) IsNot Nothing
+            type = type.BaseType
+        Loop
+        Return type.GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(target)
+    End Function
+
+    ''' <summary>
+    ''' Calls a protected On... method of target, such as OnClick of a PictureBox.
+    ''' </summary>
+    Friend Sub Raise(target As Control, method As String, e As EventArgs)
+        target.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {e})
     End Sub
 End Module
