@@ -209,9 +209,12 @@ Public Class Exif
 
         Dim weber As New WebClient()
 
-        ' The whole file is held in memory. All values are copied into fields before the Using
-        ' block disposes the image.
-        Using imgz As Image = Image.FromStream(New System.IO.MemoryStream(weber.DownloadData(url)))
+        ' The photo goes to a temporary file, as libgdiplus (Mono) gives the Exif tags only of an
+        ' image read from a file. All values are copied into fields before the Using block disposes
+        ' the image; the file is deleted then.
+        Dim file As String = System.IO.Path.GetTempFileName()
+        weber.DownloadFile(url, file)
+        Using imgz As Image = Image.FromFile(file)
 
             ' Width and Height are Integers and are never negative, so they fit UInt32.
             _ImageWidth = imgz.Width
@@ -286,6 +289,7 @@ Public Class Exif
                 End Select
             Next i
         End Using
+        System.IO.File.Delete(file)
         Return True
     End Function
 
@@ -497,6 +501,7 @@ Public Class Exif
             Case 2
                 Return "Auto bracket"
             Case Else
+                Return ""
         End Select
     End Function
 

@@ -94,16 +94,13 @@ Public Class Engine
     End Sub
 
     ''' <summary>
-    ''' Loads url, or posts form (form-urlencoded) to it, as a browser does: after the caller has
-    ''' returned, LoadStarted on the window's thread, the fetch on a worker thread, then LoadCommited
-    ''' and LoadFinished with the final address on the window's thread again.
+    ''' Loads url, or posts form (form-urlencoded) to it, as a browser does: LoadStarted at once, the
+    ''' fetch on a worker thread, then LoadCommited and LoadFinished with the final address on the
+    ''' window's thread after the caller has returned.
     ''' </summary>
     Friend Sub Open(url As String, form As String)
-        owner.BeginInvoke(New Action(
-            Sub()
-                RaiseEvent LoadStarted(Me, New LoadStartedEventArgs(url, ""))
-                Threading.ThreadPool.QueueUserWorkItem(Sub() Fetch(url, form))
-            End Sub))
+        RaiseEvent LoadStarted(Me, New LoadStartedEventArgs(url, ""))
+        Threading.ThreadPool.QueueUserWorkItem(Sub() Fetch(url, form))
     End Sub
 
     Private Sub Fetch(url As String, form As String)
@@ -118,11 +115,18 @@ Public Class Engine
                     stream.Write(body, 0, body.Length)
                 End Using
             End If
-            Using response = request.GetResponse(), reader As New IO.StreamReader(response.GetResponseStream(), Text.Encoding.UTF8)
+            Dim response As WebResponse
+            Try
+                response = request.GetResponse()
+            Catch ex As WebException When ex.Response IsNot Nothing
+                ' A page with an error status is shown all the same.
+                response = ex.Response
+            End Try
+            Using reader As New IO.StreamReader(response.GetResponseStream(), Text.Encoding.UTF8)
                 loaded = New Document(Me, response.ResponseUri.AbsoluteUri, reader.ReadToEnd())
             End Using
         Catch ex As System.Exception
-            ' A page that can't be fetched shows the error, as a browser's error page does.
+            ' A page that can't be fetched at all shows the error, as a browser's error page does.
             loaded = New Document(Me, url, "<html><body>" & WebUtility.HtmlEncode(ex.Message) & "</body></html>")
         End Try
         owner.BeginInvoke(New Action(

@@ -18,31 +18,53 @@ Friend Module Ui
         server.Start()
         WaitFor(Function() Net.NetworkInformation.IPGlobalProperties.GetIPGlobalProperties().GetActiveTcpListeners().Any(Function(e) e.Port = port))
         Environment.SetEnvironmentVariable("MONO_BROWSER_ENGINE", "webkit")
+        ' Mono keeps the registry under the home folder: each run starts with an empty one.
+        Environment.SetEnvironmentVariable("HOME", IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString())).FullName)
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
         Dim address = "http://127.0.0.1:" & port & "/"
         Global.YamarecoPictureHack.My.MySettings.Default("HomeUrl") = address & "photo_edit?did=1001"
         Return address
     End Function
 
+    Private ReadOnly tests As New Concurrent.BlockingCollection(Of Action)
+
     ''' <summary>
-    ''' Runs test on a thread of its own, as the program's window thread, and passes on its failure.
+    ''' The program's window thread: one for all tests, as the program has one.
+    ''' </summary>
+    Private ReadOnly WindowThread As Threading.Thread = StartWindowThread()
+
+    Private Function StartWindowThread() As Threading.Thread
+        Dim thread As New Threading.Thread(
+            Sub()
+                For Each test In tests.GetConsumingEnumerable()
+                    test()
+                Next
+            End Sub) With {.IsBackground = True}
+        thread.SetApartmentState(Threading.ApartmentState.STA)
+        thread.Start()
+        Return thread
+    End Function
+
+    ''' <summary>
+    ''' Runs test on the window thread, closes the forms it left open and passes on its failure.
     ''' </summary>
     Friend Sub Run(test As Action)
         Dim failure As Exception = Nothing
-        Dim thread As New Threading.Thread(
-            Sub()
-                Try
-                    test()
-                Catch ex As Exception
-                    failure = ex
-                End Try
-                For Each shown In Application.OpenForms.Cast(Of Form).ToList()
-                    shown.Dispose()
-                Next
-            End Sub)
-        thread.SetApartmentState(Threading.ApartmentState.STA)
-        thread.Start()
-        thread.Join()
+        Using done As New Threading.ManualResetEventSlim()
+            tests.Add(
+                Sub()
+                    Try
+                        test()
+                    Catch ex As Exception
+                        failure = ex
+                    End Try
+                    For Each shown In Application.OpenForms.Cast(Of Form).ToList()
+                        shown.Dispose()
+                    Next
+                    done.Set()
+                End Sub)
+            done.Wait()
+        End Using
         If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
     End Sub
 
@@ -83,6 +105,18 @@ Friend Module Ui
     Friend Function SitePage(did As String) As String
         Return New Net.WebClient With {.Encoding = Text.Encoding.UTF8}.DownloadString(Site & "photo_edit?did=" & did)
     End Function
+
+    ''' <summary>
+    ''' Opens the editing window as 入力ボックス does, lets act work in it, then closes it.
+    ''' </summary>
+    Friend Sub OpenEditBox(main As Form1, act As Action(Of frmEditBox))
+        Answer(Of frmEditBox)(
+            Sub(edit)
+                act(edit)
+                If Not edit.IsDisposed Then edit.Close()
+            End Sub)
+        main.InsertToolStripMenuItem.PerformClick()
+    End Sub
 
     ''' <summary>
     ''' Answers the first form that match finds among those the program opens from now on, modal
