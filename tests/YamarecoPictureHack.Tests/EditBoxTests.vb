@@ -100,7 +100,7 @@ Public Class EditBoxTests
     End Sub
 
     <Fact>
-    Public Sub AppendAddsEachFilledBoxToItsCaptionOnTheSite()
+    Public Sub AppendAddsEachFilledBoxToItsCaptionOnTheSiteAndLeavesTheOthers()
         Run(Sub()
                 Dim main = StartForm1()
                 Open(main, Site & "photo_edit?did=1002")
@@ -111,6 +111,7 @@ Public Class EditBoxTests
                         edit.テキストボックスを追加ToolStripMenuItem.PerformClick()
                     End Sub)
                 WaitFor(Function() SiteCaption("1002", "201") = before & vbCrLf & "追記" & vbCrLf & "二行目")
+                Assert.Equal("湯上がりの牛乳", SiteCaption("1002", "202"))
             End Sub)
     End Sub
 
@@ -133,6 +134,7 @@ Public Class EditBoxTests
                         edit.テキストボックスで上書きToolStripMenuItem.PerformClick()
                     End Sub)
                 WaitFor(Function() SiteCaption("1002", "201") = "上書きした説明")
+                Assert.Equal("湯上がりの牛乳", SiteCaption("1002", "202"))
             End Sub)
     End Sub
 
