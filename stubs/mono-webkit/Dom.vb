@@ -252,8 +252,9 @@ Public Class Element
     End Sub
 
     ''' <summary>
-    ''' A click on a submit button sends its form as a browser does: its named fields, form-urlencoded
-    ''' in UTF-8 with CR LF line breaks, posted to the form's action or the page's own address.
+    ''' A click on a submit button sends its form as a browser does: its named text fields and the button,
+    ''' form-urlencoded in UTF-8 with CR LF line breaks, posted to the form's action or the page's own
+    ''' address.
     ''' </summary>
     Public Overrides Sub FireEvent(eventName As String)
         Dim type = GetAttribute("type").ToLowerInvariant()
@@ -263,10 +264,8 @@ Public Class Element
         Dim fields As New List(Of String)
         For Each field In Elements(form.Descendants(), "*").Cast(Of Element)
             Dim kind = field.GetAttribute("type").ToLowerInvariant()
-            Dim sent = field.TagName = "TEXTAREA" OrElse
-                field.TagName = "INPUT" AndAlso Not {"submit", "button", "reset", "image", "file", "checkbox", "radio"}.Contains(kind) OrElse
-                (kind = "checkbox" OrElse kind = "radio") AndAlso field.HasAttribute("checked") OrElse
-                field.Node Is Node
+            Dim sent = field.TagName = "TEXTAREA" OrElse field.Node Is Node OrElse
+                field.TagName = "INPUT" AndAlso Not {"submit", "button", "reset", "image", "file", "checkbox", "radio"}.Contains(kind)
             If sent AndAlso field.HasAttribute("name") Then
                 Dim value = field.GetAttribute("value").Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf)
                 fields.Add(WebUtility.UrlEncode(field.GetAttribute("name")) & "=" & WebUtility.UrlEncode(value))
