@@ -40,11 +40,8 @@ Public Module Program
         Dim parts = request.Url.AbsolutePath.Split("/"c)
         Dim did = If(parts(1) = "photo_edit", request.QueryString("did"), parts.ElementAtOrDefault(2))
         Dim rows = Photos(did)
-        Dim body As Byte()
-        If rows Is Nothing Then
-            response.StatusCode = 404
-            Return
-        ElseIf parts(1) = "photo_edit" Then
+        Dim body As Byte() = Nothing
+        If rows IsNot Nothing AndAlso parts(1) = "photo_edit" Then
             If request.HttpMethod = "POST" Then
                 Using reader As New IO.StreamReader(request.InputStream, Text.Encoding.UTF8)
                     Dim form = Web.HttpUtility.ParseQueryString(reader.ReadToEnd(), Text.Encoding.UTF8)
@@ -55,19 +52,18 @@ Public Module Program
             End If
             response.ContentType = "text/html; charset=utf-8"
             body = Text.Encoding.UTF8.GetBytes(EditPage(did, rows, "http://" & request.Url.Authority & "/"))
-        ElseIf parts(1) = "photo" OrElse parts(1) = "thumb" Then
+        ElseIf rows IsNot Nothing AndAlso (parts(1) = "photo" OrElse parts(1) = "thumb") Then
             Dim file = IO.Path.Combine(data, did, IO.Path.GetFileName(parts(3)))
-            If Not IO.File.Exists(file) Then
-                response.StatusCode = 404
-                Return
+            If IO.File.Exists(file) Then
+                response.ContentType = "image/jpeg"
+                body = If(parts(1) = "photo", IO.File.ReadAllBytes(file), Thumbnail(file))
             End If
-            body = If(parts(1) = "photo", IO.File.ReadAllBytes(file), Thumbnail(file))
-            response.ContentType = "image/jpeg"
-        Else
-            response.StatusCode = 404
-            Return
         End If
-        response.OutputStream.Write(body, 0, body.Length)
+        If body Is Nothing Then
+            response.StatusCode = 404
+        Else
+            response.OutputStream.Write(body, 0, body.Length)
+        End If
     End Sub
 
     ''' <summary>

@@ -64,7 +64,6 @@ Public Class EditBoxTests
                     Sub(edit)
                         Dim target = Box(edit, "Caption102")
                         target.Focus()
-                        Box(edit, "Caption103").Text = "" ' another box keeps its text
                         target.Text = "山頂到着"
                         target.SelectionStart = 2
                         Raise(Icons(edit)(5), "OnClick", EventArgs.Empty)
