@@ -111,8 +111,10 @@ Public Class Exif
 
     Public ReadOnly Property ExposureTimeString() As String
         Get
-            ' Shows the shutter speed as a fraction. For example, 0.004 s gives 1/250. This needs
-            ' a non-zero _ExposureTime, which only happens when tag 0x829A was read.
+            ' Shows the shutter speed as a fraction. For example, 0.004 s gives 1/250, and one
+            ' second or more shows the seconds, such as 2. This needs a non-zero _ExposureTime,
+            ' which only happens when tag 0x829A was read.
+            If _ExposureTime >= 1 Then Return _ExposureTime.ToString()
             Return [String].Format("1/{0}", Math.Round(1 / _ExposureTime))
         End Get
     End Property
@@ -261,7 +263,7 @@ Public Class Exif
                     Case &H9003
                         ' The tag text has the form "yyyy:MM:dd HH:mm:ss". Text that does not
                         ' match throws FormatException out of CreateExif.
-                        Dim dt As System.DateTime = DateTime.ParseExact(toStrings(i.Value), "yyyy:MM:dd HH:mm:ss", Nothing)
+                        Dim dt As System.DateTime = DateTime.ParseExact(toStrings(i.Value), "yyyy:MM:dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
                         _DateTimeOriginal = dt
 
                     Case &H9204

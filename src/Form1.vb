@@ -180,9 +180,9 @@ Public Class Form1
             strTemp = ""
             For Each key As String In cc.Keys
                 strTemp &= key & ","
-                ' Commas in a caption become full-width commas so that restoring, which splits on
-                ' ",", gets exactly the id and the caption.
-                strTemp &= CStr(cc.Item(key)).Replace(",", "，") & vbCrLf
+                ' Line breaks in a caption become LF and commas become full-width commas so that
+                ' restoring, which splits on vbCr and ",", gets exactly the id and the caption.
+                strTemp &= CStr(cc.Item(key)).Replace(vbCrLf, vbLf).Replace(",", "，") & vbCrLf
             Next
             ' The restore menu reads with the same enc, so the two must stay in step.
             System.IO.File.WriteAllText(SaveFileDialog1.FileName, strTemp, enc)
@@ -229,7 +229,7 @@ Public Class Form1
             For Each str As String In bufStr.Split(vbCrLf)
                 buf = str.Split(",")
                 ' Drops the LF left at the start of every line after the first.
-                If buf(0).Substring(0, 1) = vbLf Then buf(0) = buf(0).Substring(1)
+                If buf(0) <> "" AndAlso buf(0).Substring(0, 1) = vbLf Then buf(0) = buf(0).Substring(1)
                 replaceTextarea(buf, eles)
             Next
         End If

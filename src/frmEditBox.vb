@@ -387,7 +387,7 @@ Public Class frmEditBox
         For Each sBuffer In s.Split(vbCr)
             ' カンマで分割
             str = sBuffer.Split(",")
-            If str(0).Substring(0, 1) = vbLf Then
+            If str(0) <> "" AndAlso str(0).Substring(0, 1) = vbLf Then
                 str(0) = str(0).Substring(1)
             End If
             replaceTextarea(str)

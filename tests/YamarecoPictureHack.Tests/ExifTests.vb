@@ -29,4 +29,18 @@ Public Class ExifTests
         Assert.Equal("", exif.ExposureMode)
         Assert.ThrowsAny(Of Net.WebException)(Function() exif.CreateExif(Site & "photo/1001/none.jpg")).Response.Close()
     End Sub
+
+    <Fact>
+    Public Sub CreateExifReadsALongExposureAndTheDateUnderAnotherCalendar()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("th-TH")
+        Try
+            Dim exif As New Exif()
+            exif.CreateExif(Site & "photo/1002/202.jpg")
+            Assert.Equal("2", exif.ExposureTimeString)
+            Assert.Equal(New Date(2024, 6, 1, 14, 20, 0), exif.DateTimeOriginal)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
 End Class

@@ -50,6 +50,22 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub ACaptionOfSeveralLinesSavedComesBackWhole()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".csv")
+        Run(Sub()
+                Dim main = StartForm1()
+                Dim caption = main.WebBrowser1.Document.GetElementById("Caption102")
+                caption.SetAttribute("value", "一行目" & vbCrLf & "二行目")
+                AnswerFile(main.SaveFileDialog1, file)
+                main.SaveDocToolStripMenuItem.PerformClick()
+                caption.SetAttribute("value", "")
+                AnswerFile(main.OpenFileDialog1, file)
+                main.RestoreDocToolStripMenuItem.PerformClick()
+                Assert.Equal("一行目" & vbLf & "二行目", main.WebBrowser1.Document.GetElementById("Caption102").GetAttribute("value").Replace(vbCrLf, vbLf))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub SaveWithoutPhotoListSaysSoAndWritesNothing()
         Run(Sub()
                 Dim main = StartForm1()
