@@ -203,8 +203,6 @@ Public Class Exif
     ''' </summary>
     Public Function CreateExif(url As String) As Boolean
 
-        Dim result As Boolean = False
-
         ' Photos without a DateTimeOriginal tag report the time of this call rather than a zero
         ' date.
         _DateTimeOriginal = Now()

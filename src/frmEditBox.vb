@@ -273,7 +273,6 @@ Public Class frmEditBox
         Dim htmlids As String()
         Dim eleid As HtmlElement
         Dim eletextarea As HtmlElement
-        Dim eleall As HtmlElementCollection
         Dim elehiddenCollection As HtmlElementCollection
         Dim did As String
         Dim elehidden As HtmlElement
@@ -335,7 +334,6 @@ Public Class frmEditBox
         Dim tempurl As String = Form1.WebBrowser1.Url.ToString()
         ' The file name takes everything after "did=" in the URL.
         Dim did As String = tempurl.Substring(tempurl.LastIndexOf("did=") + 4)
-        Dim pid As String
         Dim filename As String = "Yamareco_" + did + "_mytext.csv"
         SaveFileDialog1.Filter = strFilter
         SaveFileDialog1.FilterIndex = 1
@@ -380,7 +378,6 @@ Public Class frmEditBox
             Exit Sub
         End Try
 
-        Dim i As Integer
         Dim sBuffer As String
         Dim str As String()
         ' 改行文字で分割
@@ -463,21 +460,15 @@ Public Class frmEditBox
         Threading.Thread.Sleep(1000)
         Application.DoEvents()
 
-        Dim txt As TextBox
         Dim id As Integer
         Dim elestr As String
         Dim eleid As HtmlElement
         Dim eletextarea As HtmlElement
         Dim elebutton As HtmlElement
-        Dim eleall As HtmlElementCollection
         Dim elehiddenCollection As HtmlElementCollection
-        Dim elehiddenCollectionArr As HtmlElementCollection
         Dim buttonCollection As HtmlElementCollection
         Dim elehidden As HtmlElement
-        Dim buttonNew As String
         Dim s As String
-        Dim did As String
-        Dim pid As String
 
         elestr = "photo_list"
         eleid = Form1.WebBrowser1.Document.GetElementById(elestr)
