@@ -207,22 +207,22 @@ Public Class Exif
         ' date.
         _DateTimeOriginal = Now()
 
-        Dim weber As New WebClient()
+        Dim wc As New WebClient()
 
         ' The photo goes to a temporary file, as libgdiplus (Mono) gives the Exif tags only of an
         ' image read from a file. All values are copied into fields before the Using block disposes
         ' the image; the file is deleted then.
         Dim file As String = System.IO.Path.GetTempFileName()
-        weber.DownloadFile(url, file)
-        Using imgz As Image = Image.FromFile(file)
+        wc.DownloadFile(url, file)
+        Using img As Image = Image.FromFile(file)
 
             ' Width and Height are Integers and are never negative, so they fit UInt32.
-            _ImageWidth = imgz.Width
-            _ImageLength = imgz.Height
+            _ImageWidth = img.Width
+            _ImageLength = img.Height
 
             ' Ids are TIFF/Exif tag numbers. BitConverter reads multi-byte values in the machine's
             ' byte order.
-            For Each i As System.Drawing.Imaging.PropertyItem In imgz.PropertyItems
+            For Each i As System.Drawing.Imaging.PropertyItem In img.PropertyItems
                 Select Case i.Id
                     Case &H10F
                         ' ASCII tags carry a trailing NUL, which toStrings strips.

@@ -10,7 +10,7 @@ Public Class frmEditBox
     Dim pictureBox() As PictureBox
     Dim lblBody() As Label
     Dim txtBody() As TextBox
-    Dim txtExif() As Label
+    Dim lblExif() As Label
     Dim li = New List(Of Array)()
     Dim ToolTip1 As ToolTip
     ''' <summary>
@@ -26,7 +26,7 @@ Public Class frmEditBox
     End Function
 
     ''' <summary>
-    ''' The searchClassSrc functions return the string "1" when no child has the expected class.
+    ''' The searchClass functions return the string "1" when no child has the expected class.
     ''' </summary>
     Private Function searchClassSrc(eleLi As HtmlElement) As String
 
@@ -40,20 +40,20 @@ Public Class frmEditBox
 
         Return 1
     End Function
-    Private Function searchClassSrc2(eleLi As HtmlElement) As String
+    Private Function searchClassHref(eleLi As HtmlElement) As String
 
         For Each he In eleLi.All
             If he.GetAttribute("ClassName") = "left" Then
                 ' Takes the third anchor in the left block.
                 Dim elehs As HtmlElement = he.GetElementsByTagName("a")(2)
-                Dim herf As String = elehs.GetAttribute("href")
-                Return herf
+                Dim href As String = elehs.GetAttribute("href")
+                Return href
             End If
         Next
 
         Return 1
     End Function
-    Private Function searchClassSrc3(eleLi As HtmlElement) As String
+    Private Function searchClassExif(eleLi As HtmlElement) As String
 
         For Each he In eleLi.All
             If he.GetAttribute("ClassName") = "right" Then
@@ -134,9 +134,9 @@ Public Class frmEditBox
             ReDim pictureBox(li.Count)
             ReDim lblBody(li.Count)
             ReDim txtBody(li.Count)
-            ReDim txtExif(li.Count)
+            ReDim lblExif(li.Count)
 
-            Dim StringSplit As Single
+            Dim lblHeight As Single
             Dim i As Integer
 
             Me.SuspendLayout()
@@ -146,8 +146,8 @@ Public Class frmEditBox
                 ' Label height is 13px per line. Example: a caption with 2 line feeds gets 39px.
                 ' Each photo uses two rows: the caption at 2i and the textbox at 2i+1. The picture
                 ' and the camera text span both.
-                StringSplit = CountChar(li(i)(1), ControlChars.Lf) * 13 + 13
-                tableLayoutPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, StringSplit))
+                lblHeight = CountChar(li(i)(1), ControlChars.Lf) * 13 + 13
+                tableLayoutPanel.RowStyles.Add(New RowStyle(SizeType.Absolute, lblHeight))
                 tableLayoutPanel.RowStyles.Add(New RowStyle(SizeType.AutoSize))
 
                 pictureBox(i) = New PictureBox
@@ -175,11 +175,11 @@ Public Class frmEditBox
                 AddHandler txtBody(i).Enter, AddressOf txtBody_Enter
                 tableLayoutPanel.Controls.Add(txtBody(i), 1, i * 2 + 1)
 
-                txtExif(i) = New Label
-                txtExif(i).Text = li(i)(5)
-                txtExif(i).Dock = DockStyle.Fill
-                tableLayoutPanel.Controls.Add(txtExif(i), 2, i * 2)
-                tableLayoutPanel.SetRowSpan(txtExif(i), 2)
+                lblExif(i) = New Label
+                lblExif(i).Text = li(i)(5)
+                lblExif(i).Dock = DockStyle.Fill
+                tableLayoutPanel.Controls.Add(lblExif(i), 2, i * 2)
+                tableLayoutPanel.SetRowSpan(lblExif(i), 2)
 
             Next
 
@@ -287,10 +287,10 @@ Public Class frmEditBox
             For Each elehidden In elehiddenCollection
                 eletextarea = elehidden.GetElementsByTagName("textarea")(0)
                 Dim imgsrc As String = searchClassSrc(elehidden)
-                Dim herfsrc = searchClassSrc2(elehidden)
-                strExif = searchClassSrc3(elehidden)
+                Dim hrefsrc = searchClassHref(elehidden)
+                strExif = searchClassExif(elehidden)
 
-                htmlids = {eletextarea.GetAttribute("id"), eletextarea.GetAttribute("value"), imgsrc, herfsrc, elehidden.GetAttribute("id"), strExif}
+                htmlids = {eletextarea.GetAttribute("id"), eletextarea.GetAttribute("value"), imgsrc, hrefsrc, elehidden.GetAttribute("id"), strExif}
                 li.Add(htmlids)
             Next
 
@@ -417,12 +417,12 @@ Public Class frmEditBox
     End Sub
 
     Private Sub iconBox_Click(sender As Object, e As EventArgs)
-        Dim iconNmber As Integer = CType(sender, PictureBox).Tag
+        Dim iconNumber As Integer = CType(sender, PictureBox).Tag
         ' Setting Text resets the caret, so the position is taken first. Example: caret 5 with a
         ' 3-character icon string leaves the caret at 8.
         Dim p As Integer = txtBody(txtBodyTag).SelectionStart
-        txtBody(txtBodyTag).Text = txtBody(txtBodyTag).Text.Insert(p, gicon(iconNmber, 1))
-        txtBody(txtBodyTag).SelectionStart = p + gicon(iconNmber, 1).Length
+        txtBody(txtBodyTag).Text = txtBody(txtBodyTag).Text.Insert(p, gicon(iconNumber, 1))
+        txtBody(txtBodyTag).SelectionStart = p + gicon(iconNumber, 1).Length
         txtBody(txtBodyTag).SelectionLength = 0
 
     End Sub
