@@ -261,8 +261,7 @@ Public Class Exif
                     Case &H9003
                         ' The tag text has the form "yyyy:MM:dd HH:mm:ss". Text that does not
                         ' match throws FormatException out of CreateExif.
-                        Dim dt As System.DateTime = DateTime.ParseExact(toStrings(i.Value), "yyyy:MM:dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
-                        _DateTimeOriginal = dt
+                        _DateTimeOriginal = DateTime.ParseExact(toStrings(i.Value), "yyyy:MM:dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
 
                     Case &H9204
                         ' SRATIONAL is signed, so this uses ToInt32. For example, -2/3 gives about

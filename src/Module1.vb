@@ -182,8 +182,7 @@ Module Module1
         Try
             If Not IsNothing(reg1.GetValue(key)) Then
                 ' A DWORD value would come back as its decimal text.
-                Dim st As String = CStr(reg1.GetValue(key))
-                result = st
+                result = CStr(reg1.GetValue(key))
             End If
         Catch ex As Exception
         End Try

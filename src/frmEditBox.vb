@@ -33,8 +33,7 @@ Public Class frmEditBox
         For Each he In eleLi.All
             If he.GetAttribute("ClassName") = "left" Then
                 Dim elehs As HtmlElement = he.GetElementsByTagName("img")(0)
-                Dim imgsrc As String = elehs.GetAttribute("src")
-                Return imgsrc
+                Return elehs.GetAttribute("src")
             End If
         Next
 
@@ -46,8 +45,7 @@ Public Class frmEditBox
             If he.GetAttribute("ClassName") = "left" Then
                 ' Takes the third anchor in the left block.
                 Dim elehs As HtmlElement = he.GetElementsByTagName("a")(2)
-                Dim href As String = elehs.GetAttribute("href")
-                Return href
+                Return elehs.GetAttribute("href")
             End If
         Next
 
@@ -58,8 +56,7 @@ Public Class frmEditBox
         For Each he In eleLi.All
             If he.GetAttribute("ClassName") = "right" Then
                 Dim elehs As HtmlElement = he.GetElementsByTagName("span")(0)
-                Dim strExif As String = elehs.InnerText
-                Return strExif
+                Return elehs.InnerText
             End If
         Next
 
@@ -241,8 +238,6 @@ Public Class frmEditBox
     ''' Linear search by textarea id. It returns -1 when there is no match.
     ''' </summary>
     Private Function getId(ByVal id As String) As Integer
-        Dim result As Integer = -1
-
         Dim i As Integer
         For i = 0 To li.Count - 1
             If txtBody(i).Name = id Then
@@ -251,7 +246,7 @@ Public Class frmEditBox
 
         Next
 
-        Return result
+        Return -1
     End Function
     Private Sub frmEditBox_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         'RegistryからFormの状態などを読み込む
